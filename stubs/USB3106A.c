@@ -257,7 +257,6 @@ static void task_start(TASK *k, int trigger) {
     k->stopped = 0;
     k->triggered = !trigger;
     k->t0 = now();
-    k->count = k->read = 0;
 }
 static BOOL task_release(TASK *k) {
     free(k->buf);
@@ -384,7 +383,10 @@ BOOL USB3106A_AI_InitTask(void *h, AI_PARAM *p, void **pSampEvent) {
 }
 BOOL USB3106A_AI_StartTask(void *h) {
     BOARD *b = ai_task(h);
-    return b ? (task_start(&b->ai, b->aip.bDTriggerEn || b->aip.bATriggerEn), 1) : 0;
+    if (!b) return 0;
+    b->ai.count = b->ai.read = 0;
+    task_start(&b->ai, b->aip.bDTriggerEn || b->aip.bATriggerEn);
+    return 1;
 }
 BOOL USB3106A_AI_SendSoftTrig(void *h) {
     BOARD *b = ai_task(h);
