@@ -1,0 +1,67 @@
+Public Class FileAndConsoleTests
+
+    Private Shared Function UnitName(bytes As Byte()) As String
+        Return Text.Encoding.ASCII.GetString(bytes, 0, Array.IndexOf(bytes, CByte(0)))
+    End Function
+
+    <Fact>
+    Public Sub WritesAndReadsBackAFile()
+        Dim folder = IO.Directory.CreateTempSubdirectory().FullName, name = IO.Path.Combine(folder, "data.bin")
+        Try
+            Dim f = USB3106A_FILE_Create(name, USB3106A_FILE_OPTMODE_CREATE_ALWAYS)
+            Assert.NotEqual(New IntPtr(-1), f)
+            Dim data = {New IntPtr(&H1122334455667788), New IntPtr(&H99AABBCCDDEEFF0)}, back(1) As IntPtr
+            Assert.Equal(16UI, USB3106A_FILE_Write(f, data(0), 16))
+            Assert.Equal(16UL, USB3106A_FILE_GetLength(f))
+            Assert.True(USB3106A_FILE_SetOffset(f, 0, USB3106A_FILE_BASEMODE_BEGIN))
+            Assert.Equal(16UI, USB3106A_FILE_Read(f, back(0), 16))
+            Assert.Equal(data, back)
+            Assert.InRange(USB3106A_FILE_GetDiskFreeBytes(folder), 1UL, UInt64.MaxValue)
+            Assert.True(USB3106A_FILE_Release(f))
+        Finally
+            IO.Directory.Delete(folder, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub OpenModesAndOffsetsFollowTheFile()
+        Dim folder = IO.Directory.CreateTempSubdirectory().FullName, name = IO.Path.Combine(folder, "data.bin")
+        Try
+            Dim missing = IO.Path.Combine(folder, "missing.bin")
+            Assert.Equal(New IntPtr(-1), USB3106A_FILE_Create(missing, USB3106A_FILE_OPTMODE_OPEN_EXISTING))
+            IO.File.WriteAllBytes(name, {1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 11, 12})
+            Assert.Equal(New IntPtr(-1), USB3106A_FILE_Create(name, USB3106A_FILE_OPTMODE_CREATE_NEW))
+            Dim f = USB3106A_FILE_Create(name, USB3106A_FILE_OPTMODE_OPEN_EXISTING), tail As IntPtr
+            Assert.True(USB3106A_FILE_SetOffset(f, -8, USB3106A_FILE_BASEMODE_END))
+            Assert.Equal(8UI, USB3106A_FILE_Read(f, tail, 8))
+            Assert.Equal(New IntPtr(&HC0B0A0908070605), tail)
+            Assert.True(USB3106A_FILE_Release(f))
+        Finally
+            IO.Directory.Delete(folder, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TimesADelayInMilliseconds()
+        Dim unit As Int32, name(7) As Byte
+        Dim before = USB3106A_AUX_GetCPUTime(USB3106A_UNIT_TYPE_MS, unit, name(0))
+        Assert.True(USB3106A_AUX_DelayTime(20000))
+        Dim after = USB3106A_AUX_GetCPUTime(USB3106A_UNIT_TYPE_MS, unit, name(0))
+        Assert.InRange(after - before, 20.0, 1000.0)
+        Assert.Equal(USB3106A_UNIT_TYPE_MS, unit)
+        Assert.Equal("ms", UnitName(name))
+    End Sub
+
+    <Fact>
+    Public Sub AutoPicksTheLargestUnitOfAtLeastOne()
+        Dim unit, larger As Int32, name(7) As Byte, largerName(7) As Byte
+        Dim time = USB3106A_AUX_GetCPUTime(USB3106A_UNIT_TYPE_AUTO, unit, name(0))
+        Assert.InRange(unit, USB3106A_UNIT_TYPE_NS, USB3106A_UNIT_TYPE_D)
+        Assert.Equal({"ns", "us", "ms", "s", "m", "h", "d"}(unit), UnitName(name))
+        Assert.True(time >= 1)
+        If unit < USB3106A_UNIT_TYPE_D Then
+            Assert.True(USB3106A_AUX_GetCPUTime(unit + 1, larger, largerName(0)) < 1)
+        End If
+    End Sub
+
+End Class
