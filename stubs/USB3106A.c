@@ -258,6 +258,14 @@ static void task_start(TASK *k, int trigger) {
     k->triggered = !trigger;
     k->t0 = now();
 }
+/* The soft trigger: scans begin now if the started task waits for a trigger. */
+static BOOL task_trigger(TASK *k) {
+    if (k->started && !k->triggered) {
+        k->triggered = 1;
+        k->t0 = now();
+    }
+    return 1;
+}
 static BOOL task_release(TASK *k) {
     free(k->buf);
     *k = (TASK){0};
@@ -390,9 +398,7 @@ BOOL USB3106A_AI_StartTask(void *h) {
 }
 BOOL USB3106A_AI_SendSoftTrig(void *h) {
     BOARD *b = ai_task(h);
-    if (!b) return 0;
-    if (b->ai.started && !b->ai.triggered) { b->ai.triggered = 1; b->ai.t0 = now(); }
-    return 1;
+    return b ? task_trigger(&b->ai) : 0;
 }
 BOOL USB3106A_AI_GetStatus(void *h, STATUS *p) {
     BOARD *b = ai_task(h);
@@ -471,9 +477,7 @@ BOOL USB3106A_AO_StartTask(void *h) {
 }
 BOOL USB3106A_AO_SendSoftTrig(void *h) {
     BOARD *b = ao_task(h);
-    if (!b) return 0;
-    if (b->ao.started && !b->ao.triggered) { b->ao.triggered = 1; b->ao.t0 = now(); }
-    return 1;
+    return b ? task_trigger(&b->ao) : 0;
 }
 BOOL USB3106A_AO_GetStatus(void *h, STATUS *p) {
     BOARD *b = ao_task(h);
