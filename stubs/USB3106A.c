@@ -365,10 +365,10 @@ static BOOL status(TASK *k, int done, uint64_t sent, STATUS *p) {
     return 1;
 }
 /* Waits up to fTimeout seconds for the task to be done; ao chooses the task. */
+static BOARD *ai_task(void *h), *ao_task(void *h);
 static BOOL wait_done(void *h, int ao, double fTimeout) {
-    BOARD *b = dev(h);
+    BOARD *b = ao ? ao_task(h) : ai_task(h);
     if (!b) return 0;
-    if (!(ao ? b->ao : b->ai).inited) return fail(ERROR_TASK_FAIL);
     for (double end = now() + fTimeout; !(ao ? ao_done(b) : ai_done(b)); ai_sync(b)) {
         if (now() >= end) return 0;
         usleep(1000);
@@ -519,13 +519,15 @@ BOOL USB3106A_AO_ReadbackAnalog(void *h, double *fAnlg) {
     if (!b) return 0;
     RANGE_INFO r;
     range_info(0, &r);
-    for (int ch = 0; ch < 2; ch++) fAnlg[ch] = b2v(&r, ao_code(b, ch, now()));
+    double t = now();
+    for (int ch = 0; ch < 2; ch++) fAnlg[ch] = b2v(&r, ao_code(b, ch, t));
     return 1;
 }
 BOOL USB3106A_AO_ReadbackBinary(void *h, int16_t *nBin) {
     BOARD *b = dev(h);
     if (!b) return 0;
-    for (int ch = 0; ch < 2; ch++) nBin[ch] = ao_code(b, ch, now());
+    double t = now();
+    for (int ch = 0; ch < 2; ch++) nBin[ch] = ao_code(b, ch, t);
     return 1;
 }
 BOOL USB3106A_AO_StopTask(void *h) {
