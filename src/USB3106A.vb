@@ -529,7 +529,7 @@ Module USB3106A
     ''' <summary>
     ''' pGainInfo is a raw pointer, and IntPtr.Zero passes a null pointer.
     ''' </summary>
-    Public Declare Function USB3106A_AI_ScaleBinToVolt Lib "USB3106A.dll" (ByRef pRangeInfo As USB3106A_AI_VOLT_RANGE_INFO, ByVal pGainInfo As IntPtr, ByVal fVoltArray As Double(), ByRef nBinArray As Int16, ByVal nScaleSamps As UInt32, ByRef pSampsScaled As UInt32) As Boolean
+    Public Declare Function USB3106A_AI_ScaleBinToVolt Lib "USB3106A.dll" (ByRef pRangeInfo As USB3106A_AI_VOLT_RANGE_INFO, ByVal pGainInfo As IntPtr, ByVal fVoltArray As Double(), ByVal nBinArray As Int16(), ByVal nScaleSamps As UInt32, ByRef pSampsScaled As UInt32) As Boolean
     Public Declare Function USB3106A_AI_ScaleVoltToBin Lib "USB3106A.dll" (ByRef pRangeInfo As USB3106A_AI_VOLT_RANGE_INFO, ByVal pGainInfo As IntPtr, ByVal nBinArray As Int16(), ByVal fVoltArray As Double(), ByVal nScaleSamps As UInt32, ByRef pSampsScaled As UInt32) As Boolean
 
     '////////////////////////'

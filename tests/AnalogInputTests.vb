@@ -56,7 +56,7 @@ Public Class AnalogInputTests
         Dim volts = {0.0, 3.3, 9.99, 12.0, -1.0}, codes(4) As Int16, back(4) As Double, scaled As UInt32
         Assert.True(USB3106A_AI_ScaleVoltToBin(range, IntPtr.Zero, codes, volts, 5, scaled))
         Assert.Equal(5UI, scaled)
-        Assert.True(USB3106A_AI_ScaleBinToVolt(range, IntPtr.Zero, back, codes(0), 5, scaled))
+        Assert.True(USB3106A_AI_ScaleBinToVolt(range, IntPtr.Zero, back, codes, 5, scaled))
         For i = 0 To 2
             Assert.InRange(back(i), volts(i) - range.fCodeWidth, volts(i) + range.fCodeWidth)
         Next
