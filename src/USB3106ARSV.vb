@@ -109,7 +109,7 @@ Module USB3106ARSV
     'Performs a delay for microseconds
     Public Declare Function USB3106A_AUX_DelayTime Lib "USB3106A.dll" (ByVal nMicrosecond As UInt32) As Boolean
     ''' Gets current CPU time.
-    Public Declare Function USB3106A_AUX_GetCPUTime Lib "USB3106A.dll" (ByVal nUnitType As Int32, ByRef pRetUnitType As Int32, ByRef strUnitType As Byte) As Double
+    Public Declare Function USB3106A_AUX_GetCPUTime Lib "USB3106A.dll" (ByVal nUnitType As Int32, ByRef pRetUnitType As Int32, ByVal strUnitType As Byte()) As Double
 #End Region
 
 #End Region

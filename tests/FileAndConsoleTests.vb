@@ -44,9 +44,9 @@ Public Class FileAndConsoleTests
     <Fact>
     Public Sub TimesADelayInMilliseconds()
         Dim unit As Int32, name(7) As Byte
-        Dim before = USB3106A_AUX_GetCPUTime(USB3106A_UNIT_TYPE_MS, unit, name(0))
+        Dim before = USB3106A_AUX_GetCPUTime(USB3106A_UNIT_TYPE_MS, unit, name)
         Assert.True(USB3106A_AUX_DelayTime(20000))
-        Dim after = USB3106A_AUX_GetCPUTime(USB3106A_UNIT_TYPE_MS, unit, name(0))
+        Dim after = USB3106A_AUX_GetCPUTime(USB3106A_UNIT_TYPE_MS, unit, name)
         Assert.InRange(after - before, 20.0, 1000.0)
         Assert.Equal(USB3106A_UNIT_TYPE_MS, unit)
         Assert.Equal("ms", UnitName(name))
@@ -55,12 +55,12 @@ Public Class FileAndConsoleTests
     <Fact>
     Public Sub AutoPicksTheLargestUnitOfAtLeastOne()
         Dim unit, larger As Int32, name(7) As Byte, largerName(7) As Byte
-        Dim time = USB3106A_AUX_GetCPUTime(USB3106A_UNIT_TYPE_AUTO, unit, name(0))
+        Dim time = USB3106A_AUX_GetCPUTime(USB3106A_UNIT_TYPE_AUTO, unit, name)
         Assert.InRange(unit, USB3106A_UNIT_TYPE_NS, USB3106A_UNIT_TYPE_D)
         Assert.Equal({"ns", "us", "ms", "s", "m", "h", "d"}(unit), UnitName(name))
         Assert.True(time >= 1)
         If unit < USB3106A_UNIT_TYPE_D Then
-            Assert.True(USB3106A_AUX_GetCPUTime(unit + 1, larger, largerName(0)) < 1)
+            Assert.True(USB3106A_AUX_GetCPUTime(unit + 1, larger, largerName) < 1)
         End If
     End Sub
 
