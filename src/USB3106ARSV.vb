@@ -78,13 +78,13 @@ Module USB3106ARSV
 
 #Region "FILE RELATED FUNCTIONS"
     ''' <summary>
-    ''' The declaration has no Unicode or Auto modifier, so the file name reaches the DLL as an ANSI
-    ''' string. The returned IntPtr is the hFile that the Read, Write, GetLength, SetOffset and
-    ''' Release calls take.
+    ''' MarshalAs LPStr hands the DLL the file name as a pointer to its ANSI characters; a plain
+    ''' ByVal String in a Declare would need VBByRefStr, which .NET doesn't marshal. The returned
+    ''' IntPtr is the hFile that the Read, Write, GetLength, SetOffset and Release calls take.
     ''' </summary>
-    Public Declare Function USB3106A_FILE_Create Lib "USB3106A.dll" (ByRef strFileName As String, ByVal nOptMode As Int32) As IntPtr
-    Public Declare Function USB3106A_FILE_Read Lib "USB3106A.dll" (ByVal hFile As IntPtr, ByRef pDataBuffer As IntPtr, ByVal nSizeBytes As UInt32) As UInt32
-    Public Declare Function USB3106A_FILE_Write Lib "USB3106A.dll" (ByVal hFile As IntPtr, ByRef pDataBuffer As IntPtr, ByVal nSizeBytes As UInt32) As UInt32
+    Public Declare Function USB3106A_FILE_Create Lib "USB3106A.dll" (<Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal strFileName As String, ByVal nOptMode As Int32) As IntPtr
+    Public Declare Function USB3106A_FILE_Read Lib "USB3106A.dll" (ByVal hFile As IntPtr, ByVal pDataBuffer As IntPtr, ByVal nSizeBytes As UInt32) As UInt32
+    Public Declare Function USB3106A_FILE_Write Lib "USB3106A.dll" (ByVal hFile As IntPtr, ByVal pDataBuffer As IntPtr, ByVal nSizeBytes As UInt32) As UInt32
     Public Declare Function USB3106A_FILE_GetLength Lib "USB3106A.dll" (ByVal hFile As IntPtr) As UInt64
     ''' <summary>
     ''' nOffsetBytes is signed, so a negative value can move the pointer backward from the CURRENT
@@ -94,7 +94,7 @@ Module USB3106ARSV
     ''' <summary>
     ''' The disk name is passed as an ANSI string, as in USB3106A_FILE_Create.
     ''' </summary>
-    Public Declare Function USB3106A_FILE_GetDiskFreeBytes Lib "USB3106A.dll" (ByRef strDiskName As String) As UInt64
+    Public Declare Function USB3106A_FILE_GetDiskFreeBytes Lib "USB3106A.dll" (<Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal strDiskName As String) As UInt64
     Public Declare Function USB3106A_FILE_Release Lib "USB3106A.dll" (ByVal hFile As IntPtr) As Boolean
 #End Region
 

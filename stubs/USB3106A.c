@@ -653,9 +653,9 @@ BOOL USB3106A_CTR_ReleaseTask(void *h, U32 nChannel) {
 }
 
 /* ---- files: a handle is the file descriptor ---- */
-void *USB3106A_FILE_Create(char **strFileName, int nOptMode) {
+void *USB3106A_FILE_Create(char *strFileName, int nOptMode) {
     static const int flags[] = {0, O_CREAT | O_EXCL, O_CREAT | O_TRUNC, 0, O_CREAT};
-    int fd = nOptMode >= 1 && nOptMode <= 4 ? open(*strFileName, O_RDWR | flags[nOptMode], 0644) : -1;
+    int fd = nOptMode >= 1 && nOptMode <= 4 ? open(strFileName, O_RDWR | flags[nOptMode], 0644) : -1;
     return fd < 0 ? INVALID_HANDLE_VALUE : (void *)(intptr_t)fd;
 }
 U32 USB3106A_FILE_Read(void *hFile, void *pDataBuffer, U32 nSizeBytes) {
@@ -674,9 +674,9 @@ BOOL USB3106A_FILE_SetOffset(void *hFile, int64_t nOffsetBytes, int nBaseMode) {
     static const int whence[] = {SEEK_SET, SEEK_CUR, SEEK_END};
     return nBaseMode >= 0 && nBaseMode <= 2 && lseek((intptr_t)hFile, nOffsetBytes, whence[nBaseMode]) >= 0;
 }
-uint64_t USB3106A_FILE_GetDiskFreeBytes(char **strDiskName) {
+uint64_t USB3106A_FILE_GetDiskFreeBytes(char *strDiskName) {
     struct statvfs st;
-    return statvfs(*strDiskName, &st) ? 0 : (uint64_t)st.f_bavail * st.f_frsize;
+    return statvfs(strDiskName, &st) ? 0 : (uint64_t)st.f_bavail * st.f_frsize;
 }
 BOOL USB3106A_FILE_Release(void *hFile) { return close((intptr_t)hFile) == 0; }
 

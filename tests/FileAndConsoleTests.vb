@@ -10,11 +10,16 @@ Public Class FileAndConsoleTests
         Try
             Dim f = USB3106A_FILE_Create(name, USB3106A_FILE_OPTMODE_CREATE_ALWAYS)
             Assert.NotEqual(New IntPtr(-1), f)
-            Dim data = {New IntPtr(&H1122334455667788), New IntPtr(&H99AABBCCDDEEFF0)}, back(1) As IntPtr
-            Assert.Equal(16UI, USB3106A_FILE_Write(f, data(0), 16))
+            Dim data As Byte() = {1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 11, 12, 13, 14, 15, 16}, back(15) As Byte
+            Dim buffer = Marshal.AllocHGlobal(16)
+            Marshal.Copy(data, 0, buffer, 16)
+            Assert.Equal(16UI, USB3106A_FILE_Write(f, buffer, 16))
             Assert.Equal(16UL, USB3106A_FILE_GetLength(f))
             Assert.True(USB3106A_FILE_SetOffset(f, 0, USB3106A_FILE_BASEMODE_BEGIN))
-            Assert.Equal(16UI, USB3106A_FILE_Read(f, back(0), 16))
+            Marshal.Copy(back, 0, buffer, 16)
+            Assert.Equal(16UI, USB3106A_FILE_Read(f, buffer, 16))
+            Marshal.Copy(buffer, back, 0, 16)
+            Marshal.FreeHGlobal(buffer)
             Assert.Equal(data, back)
             Assert.InRange(USB3106A_FILE_GetDiskFreeBytes(folder), 1UL, UInt64.MaxValue)
             Assert.True(USB3106A_FILE_Release(f))
@@ -31,10 +36,11 @@ Public Class FileAndConsoleTests
             Assert.Equal(New IntPtr(-1), USB3106A_FILE_Create(missing, USB3106A_FILE_OPTMODE_OPEN_EXISTING))
             IO.File.WriteAllBytes(name, {1, 2, 3, 4, 5, 6, 7, 8, 9, 10, 11, 12})
             Assert.Equal(New IntPtr(-1), USB3106A_FILE_Create(name, USB3106A_FILE_OPTMODE_CREATE_NEW))
-            Dim f = USB3106A_FILE_Create(name, USB3106A_FILE_OPTMODE_OPEN_EXISTING), tail As IntPtr
+            Dim f = USB3106A_FILE_Create(name, USB3106A_FILE_OPTMODE_OPEN_EXISTING), tail = Marshal.AllocHGlobal(8)
             Assert.True(USB3106A_FILE_SetOffset(f, -8, USB3106A_FILE_BASEMODE_END))
             Assert.Equal(8UI, USB3106A_FILE_Read(f, tail, 8))
-            Assert.Equal(New IntPtr(&HC0B0A0908070605), tail)
+            Assert.Equal(&HC0B0A0908070605, Marshal.ReadInt64(tail))
+            Marshal.FreeHGlobal(tail)
             Assert.True(USB3106A_FILE_Release(f))
         Finally
             IO.Directory.Delete(folder, True)
